@@ -17,12 +17,12 @@ Public Class clTicketSpeichern
                     ' becomes the insert.
                     SQL = "Select {0} from ticket where ID=0"
                     SQL = String.Format(SQL, cols)
-                    ds = db.Ticket.Dataset(SQL, ds, "Ticket")
+                    ds = db.Ticket.get_Dataset(SQL, ds, "Ticket")
                     ds.Tables(0).Rows.Add()
                 Else
                     SQL = "Select {0} from ticket where ID=" & Ticket.ID.ToString
                     SQL = String.Format(SQL, cols)
-                    ds = db.Ticket.Dataset(SQL, ds, "Ticket")
+                    ds = db.Ticket.get_Dataset(SQL, ds, "Ticket")
                 End If
 
                 ' An ID that is not in the table gives no row and ends with 0.
@@ -78,14 +78,14 @@ Public Class clTicketSpeichern
                             For Each UT As clTemplateUnterticket In Ticket.Unterticket
                                 Dim ds2 As New DataSet
                                 Dim SQL2 As String = ""
-                                Dim cols2 As String = "ID,TICKETID,Typ,Adresse,Email_empfaenger,Email_CC,Kontaktart"
+                                Dim cols2 As String = "ID,TICKETID,Typ,Adresse,Ansprechpartner,Email_empfaenger,Email_CC,Kontaktart"
                                 If UT.ID = 0 Then
                                     SQL2 = String.Format("Select {0} from tickets where ID=0", cols2)
-                                    ds2 = db.Ticket.Dataset(SQL2, ds2, "Tickets")
+                                    ds2 = db.Ticket.get_Dataset(SQL2, ds2, "Tickets")
                                     ds2.Tables(0).Rows.Add()
                                 Else
                                     SQL2 = String.Format("Select {0} from tickets where ID={1}", cols2, UT.ID)
-                                    ds2 = db.Ticket.Dataset(SQL2, ds2, "Tickets")
+                                    ds2 = db.Ticket.get_Dataset(SQL2, ds2, "Tickets")
                                 End If
 
                                 If ds2.Tables(0).Rows.Count > 0 Then

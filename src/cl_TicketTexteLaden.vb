@@ -274,9 +274,9 @@ Public Class cl_TicketTexteLaden
                     If Not IsDBNull(dt.Rows(0)("Vorname")) Then
                         von_header = dt.Rows(0)("Vorname").ToString
                     End If
-                    If Not IsDBNull(dt.Rows(0)("Firma1")) Then
+                    If Not IsDBNull(dt.Rows(0)("Name")) Then
                         If Not von_header = "" Then von_header &= " "
-                        von_header &= dt.Rows(0)("Vorname").ToString
+                        von_header &= dt.Rows(0)("Name").ToString
                     End If
 
                     Dim rttNeu As New stru_TicketText

@@ -99,7 +99,7 @@ Public Class datenbank
         Return dt
     End Function
 
-    Public Function SQLausführen(befehl As String, para As SQLClient.SqlParameter()) As DataTable
+    Public Function SQLausführen(befehl As String, ParamArray para As SQLClient.SqlParameter()) As DataTable
         KeineConnectionZumServer = False
 
 

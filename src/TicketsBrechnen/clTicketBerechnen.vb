@@ -58,8 +58,26 @@ Namespace TicketsBrechnen
             Return CheckVorgaenge(Liste.ToArray)
         End Function
 
+        ''' <summary>
+        ''' Füllt die Summen: je Position die offenen Minuten in Einheiten (EinheitMinuten 0 zählt
+        ''' als 1), je Vorgang die offenen Minuten, die Minuten aller Zeiten und die offenen Einheiten.
+        ''' </summary>
         Private Function CheckVorgaenge(ByVal Vorgaenge As clTemplateVorgang()) As clTemplateVorgang()
-            Return Nothing
+            For Each v As clTemplateVorgang In Vorgaenge
+                v.Offen = 0
+                v.ZeitenOffen = 0
+                v.ZeitGesamt = 0
+                For Each p As clTemplatePosition In v.Positionen
+                    Dim Einheit As Double = If(p.EinheitMinuten = 0, 1, p.EinheitMinuten)
+                    p.Anzahl = Math.Round(p.MinutenOffen.TotalMinutes / Einheit, 2)
+                    v.Offen += p.Anzahl
+                    v.ZeitenOffen += p.MinutenOffen.TotalMinutes
+                    For Each z As clTemplateTicketsZeiten In p.Zeiten
+                        v.ZeitGesamt += z.DauerIntervall.TotalMinutes
+                    Next
+                Next
+            Next
+            Return Vorgaenge
         End Function
     End Class
 End Namespace

@@ -99,7 +99,7 @@ Namespace Verbindungen
             Dim stream As MemoryStream = New MemoryStream()
             Dim serializer As XmlSerializer = New XmlSerializer(Verbindung.GetType())
             serializer.Serialize(stream, Verbindung)
-            Dim xml As String = Encoding.UTF8.GetString(stream.GetBuffer())
+            Dim xml As String = Encoding.UTF8.GetString(stream.ToArray())
             stream.Close()
             Return xml
         End Function
