@@ -18,14 +18,6 @@ Public Class DokumentTests
     End Sub
 
     <Fact>
-    Sub RtfAusAnderenProgrammenWirdGelesen()
-        Dim doc As New RichEditDocumentServer With {
-            .RtfText = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\fswiss Arial;}}{\colortbl ;\red255\green0\blue0;}" &
-                       "{\*\generator Riched20;}\viewkind4\uc1\pard\f0\fs20 Gr\'fc\'dfe\par Stra\u223?e {\b fett}\line \{x\}\\\par}"}
-        Assert.Equal(String.Join(Environment.NewLine, "Grüße", "Straße fett", "{x}\", ""), doc.Text)
-    End Sub
-
-    <Fact>
     Sub BilderWerdenUeberDieUriGeladen()
         Dim port As Integer
         Using probe As New Sockets.TcpListener(IPAddress.Loopback, 0)

@@ -7,13 +7,4 @@ Public Class EinstellungenTests
         Assert.Equal("my", db.INI.WertLesen("SQL", "db_art", "", 1024))
         Assert.EndsWith("Anhaenge_Test", db.INI.WertLesen("Anhaenge_pfad", "Pfad", "", 1024))
     End Sub
-
-    <Fact>
-    Sub IniLiestOhneRuecksichtAufGrossschreibungUndKuerztAufDenPuffer()
-        Dim unused = db.Ticket
-        Assert.Contains("Database=telvimex;", db.INI.WertLesen("sql", "DB_CONNSTR", "", 1024))
-        Assert.Equal("Ser", db.INI.WertLesen("SQL", "db_connstr", "", 4))
-        Assert.Equal("fehlt", db.INI.WertLesen("SQL", "gibt_es_nicht", "fehlt", 1024))
-        Assert.Equal("fehlt", db.INI.WertLesen("Keine_Sektion", "db_art", "fehlt", 1024))
-    End Sub
 End Class

@@ -18,10 +18,10 @@ Friend Module HtmlFormat
             Dim tag As String = teil.Groups(2).Value.ToLowerInvariant
             If Not teil.Value.StartsWith("<") OrElse teil.Value = "<" Then
                 Dim text As String = WebUtility.HtmlDecode(Regex.Replace(teil.Value, "\s+", " "))
-                If sb.Length = 0 OrElse sb.ToString.EndsWith(vbLf) Then text = text.TrimStart(" "c)
+                If ZeilenAnfang(sb) Then text = text.TrimStart(" "c)
                 sb.Append(text)
             ElseIf tag = "br" OrElse (teil.Groups(1).Value = "/" AndAlso (tag = "p" OrElse tag = "div") AndAlso
-                                      sb.Length > 0 AndAlso Not sb.ToString.EndsWith(vbLf)) Then
+                                      Not ZeilenAnfang(sb)) Then
                 While sb.Length > 0 AndAlso sb(sb.Length - 1) = " "c
                     sb.Length -= 1
                 End While
@@ -29,5 +29,9 @@ Friend Module HtmlFormat
             End If
         Next
         Return sb.ToString.TrimEnd(" "c, vbCr(0), vbLf(0))
+    End Function
+
+    Private Function ZeilenAnfang(sb As StringBuilder) As Boolean
+        Return sb.Length = 0 OrElse sb(sb.Length - 1) = vbLf(0)
     End Function
 End Module
