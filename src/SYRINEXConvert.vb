@@ -9,39 +9,32 @@ Public Class SYRINEXConvert
     End Function
 
     Public Shared Function ToInt(Wert As Object) As Integer
-        If Wert Is Nothing OrElse Wert Is DBNull.Value Then Return 0
-        Try
-            Return CInt(Wert)
-        Catch ex As Exception
-            Return 0
-        End Try
+        Return Umwandeln(Wert, Function(w) CInt(w))
     End Function
 
     Public Shared Function ToDbl(Wert As Object) As Double
-        If Wert Is Nothing OrElse Wert Is DBNull.Value Then Return 0
-        Try
-            Return CDbl(Wert)
-        Catch ex As Exception
-            Return 0
-        End Try
+        Return Umwandeln(Wert, Function(w) CDbl(w))
     End Function
 
     ''' <summary>
     ''' Liest Booleans, "True"/"False" und Zahlen (ungleich 0 ist True).
     ''' </summary>
     Public Shared Function ToBool(Wert As Object) As Boolean
-        If Wert Is Nothing OrElse Wert Is DBNull.Value Then Return False
-        Try
-            Return CBool(Wert)
-        Catch ex As Exception
-            Return False
-        End Try
+        Return Umwandeln(Wert, Function(w) CBool(w))
     End Function
 
     Public Shared Function ToDate(Wert As Object) As Date
+        Return Umwandeln(Wert, Function(w) CDate(w))
+    End Function
+
+    ''' <summary>
+    ''' DBNull, Nothing oder ein Wert, den die Umwandlung nicht lesen kann, ergeben den leeren Wert
+    ''' des Typs.
+    ''' </summary>
+    Private Shared Function Umwandeln(Of T)(Wert As Object, Umwandlung As Func(Of Object, T)) As T
         If Wert Is Nothing OrElse Wert Is DBNull.Value Then Return Nothing
         Try
-            Return CDate(Wert)
+            Return Umwandlung(Wert)
         Catch ex As Exception
             Return Nothing
         End Try

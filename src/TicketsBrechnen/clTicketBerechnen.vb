@@ -64,9 +64,6 @@ Namespace TicketsBrechnen
         ''' </summary>
         Private Function CheckVorgaenge(ByVal Vorgaenge As clTemplateVorgang()) As clTemplateVorgang()
             For Each v As clTemplateVorgang In Vorgaenge
-                v.Offen = 0
-                v.ZeitenOffen = 0
-                v.ZeitGesamt = 0
                 For Each p As clTemplatePosition In v.Positionen
                     Dim Einheit As Double = If(p.EinheitMinuten = 0, 1, p.EinheitMinuten)
                     p.Anzahl = Math.Round(p.MinutenOffen.TotalMinutes / Einheit, 2)
