@@ -24,6 +24,11 @@ Public Class DokumentTests
             probe.Start()
             port = CType(probe.LocalEndpoint, IPEndPoint).Port
         End Using
+        ' HttpListener takes each connection on a pool thread and the provider gives up after one
+        ' second, so the pool may not have to wait before it adds threads.
+        Dim arbeiter, ein As Integer
+        Threading.ThreadPool.GetMinThreads(arbeiter, ein)
+        Threading.ThreadPool.SetMinThreads(Math.Max(arbeiter, 16), ein)
         Using listener As New HttpListener
             listener.Prefixes.Add($"http://127.0.0.1:{port}/")
             listener.Start()
