@@ -26,6 +26,7 @@ Public Class CustomImageStreamProvider
                     result = New MemoryStream()
                 End If
                 responseStream.CopyTo(result)
+                response.Close()
                 ' Rewound so the caller reads from the first byte, not from the end of the
                 ' copy.
                 result.Seek(0, SeekOrigin.Begin)

@@ -20,10 +20,10 @@ Public Class SYRINEXLog
 
             Dim Dateiname As String = "{0}_{1}_Ticket.log"
 
-            ' Dots in the short date are replaced so the date can sit inside the file name.
+            ' Dots and slashes in the short date are replaced so the date can sit inside the file name.
             Dateiname = String.Format(Dateiname,
                 System.Environment.UserName,
-                        DateTime.Now.ToShortDateString.Replace(".", "_"))
+                        DateTime.Now.ToShortDateString.Replace(".", "_").Replace("/", "_"))
 
             Dim logpath As String = Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "Log")
             If Not Directory.Exists(logpath) Then
@@ -40,10 +40,13 @@ Public Class SYRINEXLog
 
             Dim w As StreamWriter = New StreamWriter(fs)
             ' Herkunft must not be Nothing. GetType would fail here, so nothing is written and
-            ' the event is not raised.
-            w.Write(String.Format("{0}{1}{2}{3}{4}{5}", DateTime.Now, Environment.NewLine, Herkunft.GetType.Name, Environment.NewLine, txt, Environment.NewLine))
-            w.Close()
-            fs.Close()
+            ' the event is not raised; the file is closed all the same.
+            Try
+                w.Write(String.Format("{0}{1}{2}{3}{4}{5}", DateTime.Now, Environment.NewLine, Herkunft.GetType.Name, Environment.NewLine, txt, Environment.NewLine))
+            Finally
+                w.Close()
+                fs.Close()
+            End Try
 
             RaiseEvent FehlerAufgetreten(txt, Herkunft.GetType.Name)
         Catch ex As Exception

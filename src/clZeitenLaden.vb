@@ -41,14 +41,14 @@ Public Class clZeitenLaden
         Dim sqljoins As String = ""
 
         ' Entries without a sub-ticket get NULL from the tickets and Ticket_Art joins.
-        ' ZeitBerechnen then falls back to the entry's own TicketArt and takes the address from
-        ' the phone log or the ticket.
+        ' ZeitBerechnen then falls back to the entry's own TicketArt and, for an entry without
+        ' its own address, takes the address from the phone log or the ticket.
         If ZeitBerechnen Then
             sqlintervall = String.Format("Case When {0} is Null then ", sqlintervall) &
                                    "(Select Intervall from Ticket_Art ta2 where ta2.ID=tz.TicketArt) " &
                                    String.Format("Else {0} end ", sqlintervall)
             sqlIntervallArt = "Case when ta.Intervall is Null then (Select Intervall from Ticket_Art ta2 where ta2.ID=tz.TicketArt) else ta.Intervall end as IntervallArt "
-            sqlMehrerfelder = ",Case when tl.Adresse is Null then t.Adresse else tl.Adresse end as Adresse " &
+            sqlMehrerfelder = ",Case when tl.Adresse is Null then t.Adresse else tl.Adresse end as AdresseBerechnet " &
                               ",Case when ta.ID Is Null then tz.TicketArt else ta.ID end as Art "
             sqljoins =
                 "Left Outer Join Telefon_log tl on tz.Telefon_log = tl.ID " &
@@ -79,10 +79,12 @@ Public Class clZeitenLaden
             time.TelLogID = SYRINEXConvert.ToInt(row("Telefon_Log"))
             time.TicketID = SYRINEXConvert.ToInt(row("Ticket_ID"))
             time.TicketsID = SYRINEXConvert.ToInt(row("Tickets_ID"))
-            ' Adresse and Art are only selected with ZeitBerechnen. Reading them otherwise would
-            ' fail because the columns are absent.
+            ' AdresseBerechnet and Art are only selected with ZeitBerechnen. Reading them otherwise
+            ' would fail because the columns are absent. The entry's own address comes first;
+            ' without one, the address from the phone log or the ticket is taken.
             If ZeitBerechnen Then
                 time.Adresse = SYRINEXConvert.ToInt(row("Adresse"))
+                If time.Adresse = 0 Then time.Adresse = SYRINEXConvert.ToInt(row("AdresseBerechnet"))
                 time.Art = SYRINEXConvert.ToInt(row("Art"))
             End If
 

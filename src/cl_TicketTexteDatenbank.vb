@@ -12,7 +12,7 @@ Public Class cl_TicketTexteDatenbank
             If tt.ID = 0 Then
                 SQL = "Insert Into TicketTexte (TicketID, TicketsID, Mitarbeiter,Datum,PlainText,RtfText,Uebernommen,VonAdresse,Von,Anhang,Mail,Art,Taetigkeit,MailID) VALUES (@TicketID, @TicketsID, @Mitarbeiter,@Datum,@PlainText,@RtfText,@Uebernommen,@VonAdresse,@Von,@Anhang,@Mail,@Art,@Taetigkeit,@MailID)"
             Else
-                SQL = "Update TicketTexte Set Datum=@Datum,PlainText=@PlainText,RtfText=@RtfText,Mitarbeiter=@Mitarbeiter,VonAdresse=@VonAdresse,Von=@Von,Anhang=@Anhang,Mail=@Mail,Art=@Art,MailID=@MailID where ID=" & tt.ID
+                SQL = "Update TicketTexte Set Datum=@Datum,PlainText=@PlainText,RtfText=@RtfText,Mitarbeiter=@Mitarbeiter,VonAdresse=@VonAdresse,Von=@Von,Anhang=@Anhang,Mail=@Mail,Art=@Art,Taetigkeit=@Taetigkeit,MailID=@MailID where ID=" & tt.ID
             End If
             Dim ls As New List(Of SqlClient.SqlParameter)
             ls.Add(New SqlClient.SqlParameter With {.ParameterName = "Mitarbeiter", .Value = tt.Mitarbeiter})

@@ -25,9 +25,10 @@ Public Class cl_TicketTexteFunktionen
             ' Entries saved only as plain text are converted to RTF so every entry can be appended
             ' the same way.
             If RTFTextAdresse = "" And plaintextAdresse <> "" Then
-                Dim schellerehd As New DevExpress.XtraRichEdit.RichEditDocumentServer
-                schellerehd.Text = plaintextAdresse
-                RTFTextAdresse = schellerehd.RtfText
+                Using schellerehd As New DevExpress.XtraRichEdit.RichEditDocumentServer
+                    schellerehd.Text = plaintextAdresse
+                    RTFTextAdresse = schellerehd.RtfText
+                End Using
             End If
             Dim vonAdresse As Boolean = False
             Dim art As Integer = 0
@@ -58,7 +59,7 @@ Public Class cl_TicketTexteFunktionen
                         rtf.Document.AppendHtmlText(String.Format("<u>{0} / {1}:</u>", GruppeInHeader, SYRINEXConvert.ToDate(row("Datum")).ToString))
                         rtf.Document.AppendText(Environment.NewLine)
                     ElseIf row("Von") IsNot System.DBNull.Value Then
-                        rtf.Document.AppendHtmlText("<u>" & row("Von").ToString & ":</u>")
+                        rtf.Document.AppendHtmlText("<u>" & System.Net.WebUtility.HtmlEncode(row("Von").ToString) & ":</u>")
                         rtf.Document.AppendText(Environment.NewLine)
                     End If
                     rtf.Document.AppendRtfText(RTFTextAdresse)

@@ -280,6 +280,8 @@ Public Class cl_TicketTexteLaden
                     End If
 
                     Dim rttNeu As New stru_TicketText
+                    ' Without a LastUpdate the reply is dated now, as the description above is.
+                    If IsDBNull(dt.Rows(0)("LastUpdate")) Then dt.Rows(0)("LastUpdate") = Date.Now
                     rttNeu.Mitarbeiter = dt.Rows(0)("Bearbeiter")
                     rttNeu.Datum = dt.Rows(0)("LastUpdate")
                     rttNeu.PlainText = strTicketPlain

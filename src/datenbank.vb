@@ -206,7 +206,7 @@ Public Class datenbank
             ' and string literals.
             befehl = befehl.Replace("true", "1")
             befehl = befehl.Replace("false", "0")
-            bef.Trim()
+            bef = bef.Trim()
             ' And binds tighter than Or, so this reads (SELECT without INTO) or TRANSFORM, SHAPE,
             ' EXECUTE... "INTO" anywhere in the text, even inside a name or literal, sends the
             ' command to the non-query path.
@@ -244,6 +244,8 @@ Public Class datenbank
                     ElseIf soll_updaten = False Then
                         da.Fill(ds, tbl_name)
                     Else
+                        ' The builder gives the adapter the update, insert and delete commands.
+                        Dim SQLCb As New SqlClient.SqlCommandBuilder(da)
                         da.Update(ds, tbl_name)
                     End If
                     da.Dispose()
@@ -350,7 +352,7 @@ Public Class datenbank
             conn.Open()
 
             Dim bef As String = befehl.ToUpper
-            bef.Trim()
+            bef = bef.Trim()
             ' Only procedures starting with SYRINEX_ and the two SHOW forms are read as result
             ' sets; any other CALL runs as a non-query.
             If bef.StartsWith("SELECT") And bef.IndexOf("INTO") < 0 Or
@@ -388,6 +390,8 @@ Public Class datenbank
                     ElseIf soll_updaten = False Then
                         da.Fill(ds, tbl_name)
                     Else
+                        ' The builder gives the adapter the update, insert and delete commands.
+                        Dim SQLCb As New MySqlCommandBuilder(da)
                         da.Update(ds, tbl_name)
                     End If
                     da.Dispose()
@@ -636,12 +640,13 @@ Public Class datenbank
     Public Function ms_databases(connstr As String) As DataTable
         Dim dt As New DataTable
         Try
-            Dim conn As New SqlClient.SqlConnection(connstr)
-            conn.Open()
-            ' dbid 1 to 4 are the system databases master, tempdb, model and msdb.
-            Dim da As New SqlClient.SqlDataAdapter("select name from sysdatabases where dbid > 4", conn)
-            dt = New DataTable
-            da.Fill(dt)
+            Using conn As New SqlClient.SqlConnection(connstr)
+                conn.Open()
+                ' dbid 1 to 4 are the system databases master, tempdb, model and msdb.
+                Dim da As New SqlClient.SqlDataAdapter("select name from sysdatabases where dbid > 4", conn)
+                dt = New DataTable
+                da.Fill(dt)
+            End Using
         Catch ex As Exception
             SqlLog(ex.Message)
         End Try

@@ -34,6 +34,8 @@ Public Class DatenbankTests
         Dim gelesen As DataTable = d.SQLausführen("select Vorname, Name from mitarbeiter where ID=@ID", {New SqlClient.SqlParameter With {.ParameterName = "@ID", .Value = id}})
         Assert.Equal("Paul", CStr(gelesen.Rows(0)("Vorname")))
         Assert.Equal("Parameter", CStr(gelesen.Rows(0)("Name")))
+        ' A query that starts on a new line is still read as a query.
+        Assert.Equal("Parameter", CStr(d.SQLausführen(Environment.NewLine & " select Name from mitarbeiter where ID=" & id, False).Rows(0)(0)))
     End Sub
 
     <Fact>
@@ -79,6 +81,9 @@ Public Class DatenbankTests
         ds.Tables(0).Rows(0)("Vorname") = "Neu"
         Assert.True(d.save_Dataset({sql}, ds))
         Assert.Equal("Neu", CStr(Wert("select Vorname from mitarbeiter where ID=@p0", id)))
+        ds.Tables(0).Rows(0)("Vorname") = "Neuer"
+        d.update_Dataset(sql, ds, "mitarbeiter")
+        Assert.Equal("Neuer", CStr(Wert("select Vorname from mitarbeiter where ID=@p0", id)))
     End Sub
 
     <Fact>

@@ -14,7 +14,7 @@ Public Class TicketBerechnenTests
         Dim fern As Integer = Neu("tickets", "TICKETID", t1, "Typ", sechs)
         Dim fern2 As Integer = Neu("tickets", "TICKETID", t2, "Typ", sechs)
         Dim tag As Date = New Date(2001, 1, 1, 8, 0, 0).AddDays(adr1)
-        Dim zeit = Sub(ticket As Integer, unterticket As Integer, adresse As Integer, stunden As Integer, minuten As Integer, berechnet As Integer)
+        Dim zeit = Sub(ticket As Integer, unterticket As Integer, adresse As Object, stunden As Integer, minuten As Integer, berechnet As Integer)
                        Neu("ticket_zeiten", "Ticket_ID", ticket, "Tickets_ID", unterticket, "Adresse", adresse, "Mitarbeiter", ma,
                            "Datum_von", tag.AddHours(stunden), "Datum_bis", tag.AddHours(stunden).AddMinutes(minuten), "Berechnet", berechnet)
                    End Sub
@@ -23,6 +23,7 @@ Public Class TicketBerechnenTests
         zeit(t1, fern, adr1, 5, 10, 0)     ' 12 minutes, 2 units
         zeit(t1, fern, adr1, 6, 4, 0)      ' 6 minutes, 1 unit
         zeit(t2, fern2, adr2, 1, 25, 0)    ' 30 minutes, 5 units
+        zeit(t2, fern2, DBNull.Value, 2, 6, 0) ' no own address, so the ticket's: 6 minutes, 1 unit
 
         Dim vorgaenge As clTemplateVorgang() = New clTicketBerechnen().FromTimeDiff(tag.Date, tag.Date.AddDays(1))
 
@@ -34,7 +35,7 @@ Public Class TicketBerechnenTests
         Assert.Equal(5.0, erster.Offen)
         Assert.Equal(138.0, erster.ZeitenOffen)
         Assert.Equal(198.0, erster.ZeitGesamt)
-        Assert.Equal(5.0, vorgaenge(1).Offen)
+        Assert.Equal(6.0, vorgaenge(1).Offen)
 
         Assert.Equal({adr2}, New clTicketBerechnen().FromAdresse(adr2).Select(Function(v) v.Adresse))
         Dim ausTicket As clTemplateVorgang = New clTicketBerechnen().FromTicket(t1).Single

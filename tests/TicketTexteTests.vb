@@ -42,13 +42,14 @@ Public Class TicketTexteTests
         Assert.Equal({notiz}, Laden(TextFilter.Notizen))
         Assert.Equal({eigen}, Laden(taetigkeit:=7))
 
-        ' An update without an attachment keeps Anhang and Mail.
+        ' An update without an attachment keeps Anhang and Mail, and stores the activity.
         Assert.Equal(email, New cl_TicketTexteDatenbank().EintragSpeichern(New stru_TicketText With {
-            .ID = email, .Datum = Date.Today.AddHours(5), .PlainText = "geaendert", .VonAdresse = 1}))
+            .ID = email, .Datum = Date.Today.AddHours(5), .PlainText = "geaendert", .VonAdresse = 1, .Taetigkeit = 9}))
         Dim row As DataRow = Abfrage("select * from TicketTexte where ID=@p0", email).Rows(0)
         Assert.Equal("geaendert", CStr(row("PlainText")))
         Assert.Equal(5, CInt(row("Anhang")))
         Assert.True(CBool(row("Mail")))
+        Assert.Equal(9, CInt(row("Taetigkeit")))
     End Sub
 
     <Fact>
@@ -69,5 +70,11 @@ Public Class TicketTexteTests
         Assert.Equal({0, 1, 3}, dt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Von"))))
         Assert.Equal(3, Laden().Length)
         Assert.True(CBool(Wert("select Uebernommen from Chat where TicketsID=@p0", Unterticket)))
+
+        ' A reply with no LastUpdate and no description is taken over, dated now.
+        Dim ohneDatum As Integer = Neu("tickets", "TICKETID", Ticket, "Bemerkung", "Erledigt", "Bemerkung_Text", "Erledigt", "Bearbeiter", Mitarbeiter)
+        Dim antwort As DataRow = New cl_TicketTexteLaden().GetTicketTexte(Ticket, ohneDatum, "my", "").Rows.Cast(Of DataRow).Single
+        Assert.Equal("Erledigt", CStr(antwort("rtfText")))
+        Assert.StartsWith("Tina Text / " & Date.Today.ToShortDateString, CStr(antwort("Bearbeiter")))
     End Sub
 End Class
