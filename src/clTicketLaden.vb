@@ -117,10 +117,10 @@ Public Class clTicketLaden
             ' When RTF exists, the stored PlainText is replaced by the text extracted from it. The
             ' column therefore only counts for entries without RTF.
             If text.RtfText <> "" Then
-                Dim plaintextdialog As New DevExpress.XtraRichEdit.RichEditDocumentServer
-                plaintextdialog.RtfText = text.RtfText
-                text.PlainText = plaintextdialog.Text
-                plaintextdialog.Dispose()
+                Dim plaintextDokument As New DevExpress.XtraRichEdit.RichEditDocumentServer
+                plaintextDokument.RtfText = text.RtfText
+                text.PlainText = plaintextDokument.Text
+                plaintextDokument.Dispose()
             End If
             text.Datum = SYRINEXConvert.ToDate(row("Datum"))
             ' Besides the text columns, the row carries the author's ID, first name and name

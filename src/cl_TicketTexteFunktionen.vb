@@ -25,9 +25,9 @@ Public Class cl_TicketTexteFunktionen
             ' Entries saved only as plain text are converted to RTF so every entry can be appended
             ' the same way.
             If RTFTextAdresse = "" And plaintextAdresse <> "" Then
-                Using schellerehd As New DevExpress.XtraRichEdit.RichEditDocumentServer
-                    schellerehd.Text = plaintextAdresse
-                    RTFTextAdresse = schellerehd.RtfText
+                Using plaintextDokument As New DevExpress.XtraRichEdit.RichEditDocumentServer
+                    plaintextDokument.Text = plaintextAdresse
+                    RTFTextAdresse = plaintextDokument.RtfText
                 End Using
             End If
             Dim vonAdresse As Boolean = False

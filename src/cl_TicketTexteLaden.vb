@@ -97,7 +97,7 @@ Public Class cl_TicketTexteLaden
                 Dim dtDatum As DateTime = Nothing
                 Dim strVorname As String = ""
                 Dim VonAdresse As Integer = 0
-                Dim MailID As Integer = 0
+                Dim Eintragsart As Integer = 0
                 Dim Art As Integer = 0
                 Dim strVon As String = ""
                 Dim AnhangID As Integer = 0
@@ -147,14 +147,14 @@ Public Class cl_TicketTexteLaden
                 ' note (Art 4), 2 e-mail. Later checks override earlier ones, so the e-mail flag
                 ' wins over a note, and a note wins over the address origin.
                 If VonAdresse = 0 Then
-                    MailID = 0
+                    Eintragsart = 0
                 Else
-                    MailID = 1
+                    Eintragsart = 1
                 End If
 
                 If Art > 3 Then
                     If Art = 4 Then
-                        MailID = 3
+                        Eintragsart = 3
                     End If
                 End If
 
@@ -162,7 +162,7 @@ Public Class cl_TicketTexteLaden
                 If Not IsDBNull(Texte.Rows(iRow)("Mail")) Then
                     ist_email = Texte.Rows(iRow)("Mail")
                     If ist_email Then
-                        MailID = 2
+                        Eintragsart = 2
                     End If
                 End If
 
@@ -171,7 +171,7 @@ Public Class cl_TicketTexteLaden
                 End If
 
                 ' Values are matched to columns by position; see GetDt.
-                dt_returnTexte.Rows.Add(strTxt, strVon, CInt(Texte.Rows(iRow)("ID")), VonAdresse, MailID, ist_email, AnhangID, dtDatum)
+                dt_returnTexte.Rows.Add(strTxt, strVon, CInt(Texte.Rows(iRow)("ID")), VonAdresse, Eintragsart, ist_email, AnhangID, dtDatum)
             Next
 
 

@@ -495,18 +495,18 @@ Public Class datenbank
     ''' are tables. If art is neither "ms" nor "my", the result is False.
     ''' </summary>
     Public Function save_Dataset(ByVal befehl As String(), ds As DataSet) As Boolean
-        Dim datei_erfolgreich_gelesen As Boolean
+        Dim gespeichert As Boolean
 
         If art = "ms" Then
-            datei_erfolgreich_gelesen = save_dataset_ms(ds, befehl, connstr)
+            gespeichert = save_dataset_ms(ds, befehl, connstr)
         ElseIf art = "my" Then
-            datei_erfolgreich_gelesen = save_dataset_my(ds, befehl, connstr)
+            gespeichert = save_dataset_my(ds, befehl, connstr)
 
         End If
-        Return datei_erfolgreich_gelesen
+        Return gespeichert
     End Function
     Private Function save_dataset_ms(ds As DataSet, befehl As String(), connstr As String) As Boolean
-        Dim softwarequalität_gewährleistet As Boolean = False
+        Dim gespeichert As Boolean = False
 
 
         Dim conn As SqlClient.SqlConnection
@@ -541,18 +541,18 @@ Public Class datenbank
 
             Next
             conn.Close()
-            softwarequalität_gewährleistet = True
+            gespeichert = True
         Catch ex As Exception
             ' Logs the first command whatever the table that failed.
             SqlLog(ex.Message, befehl(0))
             conn.Close()
         End Try
 
-        Return softwarequalität_gewährleistet
+        Return gespeichert
     End Function
     Private Function save_dataset_my(ds As DataSet, befehl As String(), connstr As String) As Boolean
 
-        Dim softwarequalität_gewährleistet As Boolean = False
+        Dim gespeichert As Boolean = False
 
         Dim conn As MySqlConnection
 
@@ -576,13 +576,13 @@ Public Class datenbank
 
             Next
             conn.Close()
-            softwarequalität_gewährleistet = True
+            gespeichert = True
         Catch ex As Exception
             SqlLog(ex.Message, befehl(0))
             conn.Close()
         End Try
 
-        Return softwarequalität_gewährleistet
+        Return gespeichert
     End Function
     ''' <param name="sql_befehl">SQL-Befehl, der ausgeführt werden soll</param>
     ''' <returns>True, wenn die Abfrage erfolgreich war.</returns>

@@ -17,20 +17,20 @@ Namespace TicketsBrechnen
             If bis Is Nothing Then
                 bis = Date.Now.AddDays(1)
             End If
-            Dim sql As New clZeitenLaden
-            Dim alleZeiten As clTemplateTicketsZeiten() = sql.LoadTimesZeitraum(von.Value, bis.Value, True)
+            Dim clz As New clZeitenLaden
+            Dim alleZeiten As clTemplateTicketsZeiten() = clz.LoadTimesZeitraum(von.Value, bis.Value, True)
             Return VerarbeiteZeiten(alleZeiten)
         End Function
 
         Public Function FromAdresse(ByVal Adresse As Integer) As clTemplateVorgang()
-            Dim sql As New clZeitenLaden
-            Dim alleZeiten As clTemplateTicketsZeiten() = sql.LoadTimesAdresse(Adresse, True)
+            Dim clz As New clZeitenLaden
+            Dim alleZeiten As clTemplateTicketsZeiten() = clz.LoadTimesAdresse(Adresse, True)
             Return VerarbeiteZeiten(alleZeiten)
         End Function
 
         Public Function FromTicket(ByVal TicketID As Integer) As clTemplateVorgang()
-            Dim sql As New clZeitenLaden
-            Dim alleZeiten As clTemplateTicketsZeiten() = sql.LoadTimesTicket(TicketID, True)
+            Dim clz As New clZeitenLaden
+            Dim alleZeiten As clTemplateTicketsZeiten() = clz.LoadTimesTicket(TicketID, True)
             Return VerarbeiteZeiten(alleZeiten)
         End Function
 

@@ -57,9 +57,9 @@ Namespace Verbindungen
             db.Ticket.SQLausführen($"Insert Into VerbindungenOrdner (AdresseID,Bezeichnung,ParentID) VALUES ({AdresseID},@Bezeichnung,{ParentID})",
                                    {New SqlClient.SqlParameter() With {.ParameterName = "@Bezeichnung", .Value = Bezeichnung}})
         End Sub
-        Public Sub OrdnerLoeschen(ByVal OrderID As Integer)
-            db.Ticket.SQLausführen($"Delete from Verbindungen where OrdnerID={OrderID}", False)
-            db.Ticket.SQLausführen($"Delete from VerbindungenOrdner where ID={OrderID}", False)
+        Public Sub OrdnerLoeschen(ByVal OrdnerID As Integer)
+            db.Ticket.SQLausführen($"Delete from Verbindungen where OrdnerID={OrdnerID}", False)
+            db.Ticket.SQLausführen($"Delete from VerbindungenOrdner where ID={OrdnerID}", False)
         End Sub
         Public Function GetVerbindung(ByVal ID As Integer) As mVerbindung
             Dim dt As DataTable = db.Ticket.SQLausführen($"Select * from Verbindungen where ID={ID}", False)
