@@ -25,7 +25,7 @@ Public Class clTicketLaden
                 Dim dt_Adresse As DataTable = db.Ticket.SQLausführen("Select * from adressen where ID=" & Ticket.AdresseID.ToString, False)
                 If dt_Adresse.Rows.Count > 0 Then
                     Ticket.Adresse = New clTemplateAdresse
-                    Ticket.Adresse = DirectCast(SYRINEXHelper.FillClass(Ticket.Adresse, dt_Adresse, 0), Global.TelviMex.Core.clTemplateAdresse)
+                    Ticket.Adresse = DirectCast(SYRINEXHelper.FillClass(Ticket.Adresse, dt_Adresse, 0), clTemplateAdresse)
                 End If
             End If
 
@@ -33,11 +33,7 @@ Public Class clTicketLaden
             Ticket.Abgeschlossen = SYRINEXConvert.ToBool(row("Abgeschlossen"))
             ' TicketsID 0, the default, loads all sub-tickets of the ticket. Any other value loads
             ' only the sub-ticket with that ID.
-            If TicketsID >= 0 Then
-                Ticket.Unterticket = LoadTickets(TicketID, TicketsID, UnterticketsOhneDetails)
-            Else
-                Ticket.Unterticket = LoadTickets(TicketID, TicketsID, UnterticketsOhneDetails)
-            End If
+            Ticket.Unterticket = LoadTickets(TicketID, TicketsID, UnterticketsOhneDetails)
 
         End If
         Return Ticket

@@ -107,15 +107,13 @@ Public Class cl_AdressenSync
             ID_intern = dt.Rows(0)("ID")
         End If
 
-        Dim ID_ = ID_intern
-        adresse_aktualisieren = ID_
         '----------------------------------------
         ' Daten aus fremdadresse an eigene adresse übertragen
         '----------------------------------------
 
         'Daten übertragen
 
-        Dim sql_intern = "Select ID,Fremd_ID, Mandant,Art,Nummer,Suchbegriff,Anrede,Firma1,Firma2,Name,Vorname,Titel, Strasse,Land,Plz,Ort, Plz_Postfach, Postfach, Telefon,Telefon2,Telefax,Handy, EMail,Internet,WavMinuten from adressen where ID=" & ID_
+        Dim sql_intern = "Select ID,Fremd_ID, Mandant,Art,Nummer,Suchbegriff,Anrede,Firma1,Firma2,Name,Vorname,Titel, Strasse,Land,Plz,Ort, Plz_Postfach, Postfach, Telefon,Telefon2,Telefax,Handy, EMail,Internet,WavMinuten from adressen where ID=" & ID_intern
 
 
 

@@ -40,11 +40,6 @@ Public Class cl_TicketTexteLaden
         Try
             Dim dt_returnTexte As DataTable
             Dim sql As String
-            Dim ts_ID As Integer
-            Dim t_ID As Integer
-            t_ID = TicketID
-            ts_ID = TicketsID
-
             dt_returnTexte = GetDt()
             sql = ""
             Dim Texte As DataTable
@@ -68,7 +63,7 @@ Public Class cl_TicketTexteLaden
             End If
 
             ' TicketsID selects the sub-ticket. TicketID is only used when entries are migrated.
-            Dim strWhereTickets As String = "and tt.TicketsID = " & ts_ID & sql
+            Dim strWhereTickets As String = "and tt.TicketsID = " & TicketsID & sql
 
             ' Rows with Geloescht NULL or 0 count as not deleted. The newest entries come first.
             Dim strSqlText As String = "Select tt.*, m.Vorname, m.Name " &
@@ -83,8 +78,8 @@ Public Class cl_TicketTexteLaden
             ' migrated entries are returned in this same call.
             If Taetigkeit = 0 And Filter = TextFilter.Keiner Then
                 If Texte.Rows.Count = 0 Then
-                    AlteTicketTexteUebernehmen(db.Ticket, t_ID, ts_ID)
-                    AlteChatNachrichtenUebernehmen(db.Ticket, t_ID, ts_ID)
+                    AlteTicketTexteUebernehmen(db.Ticket, TicketID, TicketsID)
+                    AlteChatNachrichtenUebernehmen(db.Ticket, TicketID, TicketsID)
                     Texte = db.Ticket.SQLausführen(strSqlText, False)
                 End If
             End If
@@ -224,8 +219,7 @@ Public Class cl_TicketTexteLaden
                 'Wenn es immer noch leer ist - dann übernehmen wir es nicht (war dort nie ein Text drin)
                 If Not strTicketPlain = "" Then
                     Dim rttNeu As New stru_TicketText
-                    If Not IsDBNull(dt.Rows(0)("LastUpdate")) Then
-                    Else
+                    If IsDBNull(dt.Rows(0)("LastUpdate")) Then
                         ' The fallback is written into the row itself so that the date and header
                         ' below read LastUpdate without a NULL.
                         dt.Rows(0)("LastUpdate") = Date.Now

@@ -75,7 +75,6 @@ Public Class datenbank
     '''   </summary>
     '''   <param name="befehl">SQL-Befehl</param>
     Public Function SQLausführen(ByVal befehl As String, Optional sql_boost As Boolean = False) As DataTable
-        Dim starttime As Date = Date.Now
         KeineConnectionZumServer = False
 
 
@@ -264,7 +263,7 @@ Public Class datenbank
                     par = Nothing
                 End If
                 Try
-                    Dim sef As String = "Betroffene Datensätze: " & sqlcmd.ExecuteNonQuery.ToString
+                    sqlcmd.ExecuteNonQuery()
 
                     ' This runs on the same freshly opened connection. It returns the identity
                     ' created by this command (or its triggers); after an UPDATE or DELETE the
@@ -419,10 +418,6 @@ Public Class datenbank
                             ' value is kept as it is.
                             If p.Value IsNot Nothing Then
                                 If p.Value.GetType = GetType(String) Then
-                                    Dim s As String = ClearText(p.Value.ToString)
-                                    If p.Value.ToString <> s Then
-                                        p.Value = ClearText(p.Value.ToString)
-                                    End If
                                     p.Value = ClearText(p.Value.ToString)
                                 End If
                             End If
@@ -436,7 +431,7 @@ Public Class datenbank
                     par = Nothing
                 End If
                 Try
-                    Dim ret As String = "Betroffene Datensätze: " & sqlcmd.ExecuteNonQuery.ToString
+                    sqlcmd.ExecuteNonQuery()
                     ' This runs on the same freshly opened connection. It returns the new
                     ' AUTO_INCREMENT id after an INSERT, otherwise 0.
                     Dim da As New MySqlDataAdapter("SELECT LAST_INSERT_ID()", conn)
@@ -532,8 +527,7 @@ Public Class datenbank
                 SQLCb.DataAdapter = da
                 SQLCb.SetAllValues = False
                 SQLCb.ConflictOption = ConflictOption.OverwriteChanges
-                Dim ad As SqlClient.SqlCommand
-                ad = SQLCb.GetUpdateCommand
+                SQLCb.GetUpdateCommand()
                 ' There is no transaction: when a table fails, the loop stops, and tables saved
                 ' earlier stay saved.
                 da.Update(ds.Tables(i))
@@ -569,8 +563,7 @@ Public Class datenbank
                 SQLCb.DataAdapter = da
                 SQLCb.SetAllValues = False
                 SQLCb.ConflictOption = ConflictOption.OverwriteChanges
-                Dim ad As MySqlCommand
-                ad = SQLCb.GetUpdateCommand
+                SQLCb.GetUpdateCommand()
                 da.Update(ds.Tables(i))
                 da.Dispose()
 
