@@ -212,7 +212,7 @@ Public Class clTicketSpeichern
                                             End If
 
                                             ls.Add(New SqlClient.SqlParameter With {.ParameterName = "@Uebernommen", .Value = 1})
-                                            ls.Add(New SqlClient.SqlParameter With {.ParameterName = "@Art", .Value = 3})
+                                            ls.Add(New SqlClient.SqlParameter With {.ParameterName = "@Art", .Value = CInt(TicketTextArt.Normal)})
 
                                             ls.Add(New SqlClient.SqlParameter With {.ParameterName = "@VonAdresse", .Value = 1})
                                             ls.Add(New SqlClient.SqlParameter With {.ParameterName = "@Von", .Value = txt.VonHeader})

@@ -40,8 +40,8 @@ Public Class cl_TicketTexteFunktionen
             If row("Art") IsNot System.DBNull.Value Then art = CType(row("Art"), Integer)
             ' Art 4 and higher is included only with AllesZurückgeben, and never with
             ' OhneEigeneEmails.
-            If art > 3 And Not AllesZurückgeben Then Continue For
-            If art > 3 And OhneEigeneEmails Then Continue For
+            If art > TicketTextArt.Normal And Not AllesZurückgeben Then Continue For
+            If art > TicketTextArt.Normal And OhneEigeneEmails Then Continue For
             If row("VonAdresse") Is System.DBNull.Value Then vonAdresse = False Else vonAdresse = CType(row("VonAdresse"), Boolean)
             ' AndAlso stops before the Boolean cast when Mail is DBNull.
             If vonAdresse = False And row("Mail") IsNot System.DBNull.Value And OhneEigeneEmails AndAlso CType(row("Mail"), Boolean) Then Continue For

@@ -147,8 +147,8 @@ Public Class cl_TicketTexteLaden
                     Eintragsart = 1
                 End If
 
-                If Art > 3 Then
-                    If Art = 4 Then
+                If Art > TicketTextArt.Normal Then
+                    If Art = TicketTextArt.Intern Then
                         Eintragsart = 3
                     End If
                 End If

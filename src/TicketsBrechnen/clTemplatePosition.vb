@@ -18,7 +18,7 @@ Public Class clTemplatePosition
     End Property
     Public Sub AddZeit(ByVal Zeit As clTemplateTicketsZeiten)
         _zeiten.Add(Zeit)
-        If Zeit.Berechnen = False Then
+        If Zeit.Berechnen = clTemplateTicketsZeiten.ZeitZuBerechnen.ZuBerechnen Then
             _minutenOffen = _minutenOffen.Add(Zeit.DauerIntervall)
         End If
     End Sub
