@@ -175,13 +175,13 @@ Public Class clTicketSpeichern
                                             ' Every staff row of this sub-ticket gets an unseen
                                             ' entry, including rows from earlier saves.
                                             SQL_Log = String.Format("INSERT INTO Log_Mitarbeiter (Log_ID, Mitarbeiter,Gesehen,Geoeffnet) Select {0},Mitarbeiter,0,0 from ticket_bearbeiter where Tickets = {1} and Mitarbeiter is not null", LogID, UT.ID)
-                                            Dim dtLog_MA As DataTable = db.Ticket.SQLausführen(SQL_Log, False)
+                                            db.Ticket.SQLausführen(SQL_Log, False)
 
                                             ' Members of assigned groups get entries with
                                             ' Gruppe=1. Someone assigned directly and through a
                                             ' group gets two entries.
                                             SQL_Log = String.Format("INSERT INTO Log_Mitarbeiter (Log_ID,Mitarbeiter,Gesehen,Gruppe,Geoeffnet) Select {0},gm.Mitarbeiter,0,1,0 from gruppen_mitarbeiter gm Inner join ticket_bearbeiter tb on gm.Gruppe = tb.Gruppe where tb.Tickets = {1} ", LogID, UT.ID)
-                                            Dim dtLogGr As DataTable = db.Ticket.SQLausführen(SQL_Log, False)
+                                            db.Ticket.SQLausführen(SQL_Log, False)
                                         End If
 
                                         ' Every text is stored as new with Uebernommen=1, Art=3,

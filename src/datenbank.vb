@@ -223,7 +223,6 @@ Public Class datenbank
                         da = New SqlClient.SqlDataAdapter(befehl, conn)
 
                     Else
-                        da = New SqlClient.SqlDataAdapter("", conn)
                         Dim selcmd As New SqlClient.SqlCommand(befehl, conn)
                         ' The caller's SqlParameter objects are copied by name and value rather
                         ' than added themselves. A parameter can belong to only one collection,
@@ -362,13 +361,10 @@ Public Class datenbank
                     bef.StartsWith("SHOW PROCEDURE ") Then
                 Try
                     'Daten abrufen>
-                    Dim da As New MySqlDataAdapter()
+                    Dim da As MySqlDataAdapter
                     If par Is Nothing Then
                         da = New MySqlDataAdapter(befehl, conn)
-                        da.SelectCommand = New MySqlCommand(befehl, conn)
                     Else
-                        da = New MySqlDataAdapter("", conn)
-
                         Dim selcmd As New MySqlCommand(befehl, conn)
                         For Each p As SqlClient.SqlParameter In par
                             ' MySQL parameter names need the "@" prefix. The caller's parameter
@@ -694,8 +690,6 @@ Public Class datenbank
     Public Sub SQLausführen_ms_rtf(tabelle As String, sql_where As String, felder As String(), rtf_texte As Object(), connstr As String)
         Dim conn As New SqlClient.SqlConnection(connstr)
         Try
-
-            conn = New SqlClient.SqlConnection(connstr)
             conn.Open()
 
             If sql_where = "" Then
@@ -771,8 +765,6 @@ Public Class datenbank
     Public Sub SQLausführen_my_rtf(tabelle As String, sql_where As String, felder As String(), rtf_texte As Object(), connstr As String)
         Dim conn As New MySqlConnection(connstr)
         Try
-
-            conn = New MySqlConnection(connstr)
             conn.Open()
 
             If sql_where = "" Then
